@@ -132,7 +132,7 @@ Module modCommon
             ' The API writes the value and then a null into the buffer, and only the text before
             ' the first null is returned. With a 255 character buffer, values longer than 254
             ' characters come back cut.
-            Inifile_Read = Left(str, InStr(str, vbNullChar) - 1)
+            Inifile_Read = Strings.Left(str, InStr(str, vbNullChar) - 1)
         End If
     End Function
 
