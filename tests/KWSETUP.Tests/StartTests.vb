@@ -105,7 +105,7 @@ Public Class StartTests
             ' The maintenance program fails for an insurer that has no database.
             If fail Then Prepare(form, "13", "398", "保険", form.CheckBox11) Else Prepare(form, "13", "5", "保険")
             Start(form)
-            Assert.Equal(form.lsMesss.Items.Cast(Of String)(), File.ReadAllLines(LogFile))
+            Assert.Equal(String.Concat(form.lsMesss.Items.Cast(Of String)().Select(Function(l) l & vbLf)), File.ReadAllText(LogFile))
             form.btnEnd.PerformClick()
             Assert.False(form.Visible)
         End Using
