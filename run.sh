@@ -15,7 +15,7 @@ install() {
         xvfb gcc postgresql-15 unixodbc odbc-postgresql
     if command -v pg_lsclusters >/dev/null; then
         pg_lsclusters -h | while read -r ver name port status _; do
-            [ "$status" = online ] && pg_ctlcluster "$ver" "$name" stop
+            if [ "$status" = online ]; then pg_ctlcluster "$ver" "$name" stop; fi
         done
     fi
 }
