@@ -146,51 +146,45 @@ static const char *ini_path(const char *file, char *buf)
     return buf;
 }
 
-/* True when line is "[section]" for this section, matched without case. */
-static int is_section(char *line, const char *section, int *any)
+/* -1 when line is no "[name]" header, else whether it names this section (without case). */
+static int header(const char *line, const char *section)
 {
-    char *s = trim(line);
-    *any = 0;
-    if (*s != '[')
-        return 0;
-    char *e = strchr(s, ']');
-    if (!e)
-        return 0;
-    *any = 1;
+    char copy[4096];
+    snprintf(copy, sizeof copy, "%s", line);
+    char *s = trim(copy), *e = strchr(s, ']');
+    if (*s != '[' || !e)
+        return -1;
     *e = '\0';
     return strcasecmp(trim(s + 1), section) == 0;
 }
 
-/* Splits "key=value"; true when the key matches without case, value then points at the value. */
-static int is_key(char *line, const char *key, char **value)
+/* The value, copied to out, when line is "key=value" for this key (without case); else NULL. */
+static const char *key_value(const char *line, const char *key, char *out, size_t size)
 {
-    char *eq = strchr(line, '=');
-    if (!eq || *trim(line) == ';')
-        return 0;
+    char copy[4096];
+    snprintf(copy, sizeof copy, "%s", line);
+    char *eq = strchr(copy, '=');
+    if (!eq || *trim(copy) == ';')
+        return NULL;
     *eq = '\0';
-    int hit = strcasecmp(trim(line), key) == 0;
-    *value = trim(eq + 1);
-    return hit;
+    if (strcasecmp(trim(copy), key) != 0)
+        return NULL;
+    snprintf(out, size, "%s", trim(eq + 1));
+    return out;
 }
 
 int GetPrivateProfileStringA(const char *section, const char *key, const char *def,
                              char *out, int size, const char *file)
 {
-    char path[PATH_MAX], line[4096];
+    char path[PATH_MAX], line[4096], found[4096];
     const char *value = def ? def : "";
-    char found[4096];
     FILE *f = fopen(ini_path(file, path), "r");
     if (f) {
-        int in = 0, any;
+        int in = 0, h;
         while (fgets(line, sizeof line, f)) {
-            char copy[4096], *v;
-            strcpy(copy, line);
-            if (is_section(copy, section, &any) || any) {
-                in = !!is_section(line, section, &any);
-                continue;
-            }
-            if (in && is_key(line, key, &v)) {
-                snprintf(found, sizeof found, "%s", v);
+            if ((h = header(line, section)) >= 0)
+                in = h;
+            else if (in && key_value(line, key, found, sizeof found)) {
                 value = found;
                 break;
             }
@@ -210,14 +204,14 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
 int WritePrivateProfileStringA(const char *section, const char *key, const char *value,
                                const char *file)
 {
-    char path[PATH_MAX], line[4096], copy[4096];
+    char path[PATH_MAX], line[4096], found[4096];
     const char *name = ini_path(file, path);
     size_t cap = 1 << 16, len = 0;
     char *text = malloc(cap);
     if (!text)
         return 0;
     text[0] = '\0';
-    int in = 0, done = 0, any;
+    int in = 0, done = 0;
     FILE *f = fopen(name, "r");
 
 #define ADD(...) do { \
@@ -228,22 +222,17 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
 
     if (f) {
         while (fgets(line, sizeof line, f)) {
-            char *v;
-            strcpy(copy, line);
-            if (is_section(copy, section, &any) || any) {
+            int h = header(line, section);
+            if (h >= 0) {
                 if (in && !done) {
                     ADD("%s=%s\r\n", key, value);
                     done = 1;
                 }
-                strcpy(copy, line);
-                in = is_section(copy, section, &any);
-            } else if (in && !done) {
-                strcpy(copy, line);
-                if (is_key(copy, key, &v)) {
-                    ADD("%s=%s\r\n", key, value);
-                    done = 1;
-                    continue;
-                }
+                in = h;
+            } else if (in && !done && key_value(line, key, found, sizeof found)) {
+                ADD("%s=%s\r\n", key, value);
+                done = 1;
+                continue;
             }
             ADD("%s%s", line, strchr(line, '\n') ? "" : "\r\n");
         }
