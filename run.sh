@@ -34,6 +34,11 @@ build() {
 
 case ${1:-} in
     start) install; build src/KWSETUP.vbproj; exec mono KWSETUP.exe ;;
-    test) install; build tests/KWSETUP.Tests/KWSETUP.Tests.vbproj; exec mono KWSETUP.Tests.exe ;;
+    test)
+        install
+        # The tests start from the shipped settings, kept beside them as kwsetup.ini.orig.
+        rm -f tests/KWSETUP.Tests/bin/Release/net48/kwsetup.ini*
+        build tests/KWSETUP.Tests/KWSETUP.Tests.vbproj
+        exec mono KWSETUP.Tests.exe ;;
     *) echo "usage: $0 start|test" >&2; exit 2 ;;
 esac

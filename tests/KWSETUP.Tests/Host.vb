@@ -11,7 +11,7 @@ Module Host
     Public ReadOnly Ini As String = Dir & "kwsetup.ini"
     Public ReadOnly LogFile As String = Path.GetTempPath() & "KWSETUP.log"
     Public Const Calls As String = "/Windows/calls.log"
-    ''' <summary>The texts of the message boxes closed since the form was opened.</summary>
+    ''' <summary>The texts of the message boxes closed since Reset.</summary>
     Public ReadOnly Shown As New List(Of String)
 
     ''' <summary>Puts back the shipped settings and clears the log and the stand-ins' record.</summary>
