@@ -26,14 +26,15 @@ case $(basename "$0") in
             args+=("$arg")
         done
         pass=/Users/$(id -un)/AppData/Roaming/postgresql/pgpass.conf
+        copy=""
         if [ -f "$pass" ]; then
-            PGPASSFILE=$(mktemp)
-            export PGPASSFILE
-            install -m 600 "$pass" "$PGPASSFILE"
+            copy=$(mktemp)
+            install -m 600 "$pass" "$copy"
+            export PGPASSFILE=$copy
         fi
         "$pgbin/$tool" -h localhost -p 5432 -w "${args[@]}"
         rc=$?
-        [ -n "$PGPASSFILE" ] && rm -f "$PGPASSFILE"
+        [ -n "$copy" ] && rm -f "$copy"
         exit $rc ;;
     uninstall-postgresql.exe)
         server -m fast stop
