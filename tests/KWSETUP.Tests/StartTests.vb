@@ -101,8 +101,10 @@ Public Class StartTests
     <InlineData(False)>
     <InlineData(True)>
     Public Sub ProgressLog_KeepsEveryLineAndEndDeletesItOnlyWithoutFailure(fail As Boolean)
+        ' The maintenance program fails for an insurer that has no database. Without chitan the
+        ' run opens no data source: one looked up before DB作成 made it stays unknown to this process.
+        SetIni("INSTALL", "chitan", "0")
         Using form = Open()
-            ' The maintenance program fails for an insurer that has no database.
             If fail Then Prepare(form, "13", "398", "保険", form.CheckBox11) Else Prepare(form, "13", "5", "保険")
             Start(form)
             Assert.Equal(String.Concat(form.lsMesss.Items.Cast(Of String)().Select(Function(l) l & vbLf)), File.ReadAllText(LogFile))
