@@ -6,6 +6,9 @@
  * path such as C:\KLWEB\X either as one name in the working folder or as ./C:/KLWEB/X; both are
  * turned into /KLWEB/X, the place where Mono starts C:\X\y.exe. A mkdir there also makes the
  * missing parent folders, as Windows' CreateDirectory does for .NET. Drive D: is not mapped.
+ *
+ * Mono's drive calls (DriveInfo) see drive C: too: /proc/self/mountinfo, read through open, gets
+ * a copy of the root's line with C as its mount point, and statfs/statvfs on C answer for /.
  */
 #define _GNU_SOURCE
 #include <ctype.h>
@@ -19,7 +22,10 @@
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
+#include <sys/mman.h>
 #include <sys/stat.h>
+#include <sys/statfs.h>
+#include <sys/statvfs.h>
 #include <sys/time.h>
 #include <unistd.h>
 #include <utime.h>
@@ -50,17 +56,42 @@ static const char *map_path(const char *p, char *buf)
     if (!real_##name) real_##name = (__typeof__(name) *)dlsym(RTLD_NEXT, #name)
 #define MAPPED(path) char buf_##path[PATH_MAX]; path = map_path(path, buf_##path)
 
+#define MOUNTINFO "/proc/self/mountinfo"
+
+/* The mount list with the root's line repeated as mount point C, in a file of its own. */
+static int mountinfo_with_c(void)
+{
+    char line[4096], copy[4096] = "";
+    FILE *in = fopen(MOUNTINFO, "r");
+    int fd = memfd_create("mountinfo", 0);
+    if (!in || fd < 0)
+        return -1;
+    while (fgets(line, sizeof line, in)) {
+        write(fd, line, strlen(line));
+        /* fields: id parent major:minor root mount-point ... */
+        char *p = line;
+        for (int i = 0; i < 4 && p; i++)
+            p = strchr(p, ' ') ? strchr(p, ' ') + 1 : NULL;
+        if (p && strncmp(p, "/ ", 2) == 0)
+            snprintf(copy, sizeof copy, "%.*sC%s", (int)(p - line), line, p + 1);
+    }
+    fclose(in);
+    write(fd, copy, strlen(copy));
+    lseek(fd, 0, SEEK_SET);
+    return fd;
+}
+
 int open(const char *path, int flags, ...)
 {
     va_list ap; va_start(ap, flags); mode_t mode = va_arg(ap, mode_t); va_end(ap);
     REAL(open); MAPPED(path);
-    return real_open(path, flags, mode);
+    return strcmp(path, MOUNTINFO) == 0 ? mountinfo_with_c() : real_open(path, flags, mode);
 }
 int open64(const char *path, int flags, ...)
 {
     va_list ap; va_start(ap, flags); mode_t mode = va_arg(ap, mode_t); va_end(ap);
     REAL(open64); MAPPED(path);
-    return real_open64(path, flags, mode);
+    return strcmp(path, MOUNTINFO) == 0 ? mountinfo_with_c() : real_open64(path, flags, mode);
 }
 int openat(int dir, const char *path, int flags, ...)
 {
@@ -97,6 +128,12 @@ int utimensat(int dir, const char *path, const struct timespec t[2], int flags)
 {
     REAL(utimensat); MAPPED(path); return real_utimensat(dir, path, t, flags);
 }
+/* Drive C as Mono names it from the mount list is the root. */
+#define DRIVE(path) MAPPED(path); if (strcmp(path, "C") == 0) path = "/"
+int statfs(const char *path, struct statfs *st) { REAL(statfs); DRIVE(path); return real_statfs(path, st); }
+int statfs64(const char *path, struct statfs64 *st) { REAL(statfs64); DRIVE(path); return real_statfs64(path, st); }
+int statvfs(const char *path, struct statvfs *st) { REAL(statvfs); DRIVE(path); return real_statvfs(path, st); }
+int statvfs64(const char *path, struct statvfs64 *st) { REAL(statvfs64); DRIVE(path); return real_statvfs64(path, st); }
 char *realpath(const char *path, char *resolved) { REAL(realpath); MAPPED(path); return real_realpath(path, resolved); }
 ssize_t readlink(const char *path, char *out, size_t size)
 {

@@ -17,6 +17,12 @@ Public Class StartTests
             Next
             Assert.True(form.btnExec.Enabled)
             Assert.Empty(Shown)
+            ' Drive C is the root here; this machine has no drive D, so both targets stay on C.
+            Dim free = CInt(Sh("df -m --output=avail / | tail -1"))
+            Assert.Matches("^Cドライブ:[0-9,]+ MB$", form.lbCFree.Text)
+            Assert.InRange(CInt(form.lbCFree.Text.Split(":"c, " "c)(1).Replace(",", "")), free - 100, free + 100)
+            Assert.Equal("", form.lbDFree.Text)
+            Assert.False(form.CheckBox4.Enabled Or form.CheckBox6.Enabled)
         End Using
     End Sub
 
