@@ -71,7 +71,8 @@ static int mountinfo_with_c(void)
         /* fields: id parent major:minor root mount-point ... */
         char *p = line;
         for (int i = 0; i < 4 && p; i++)
-            p = strchr(p, ' ') ? strchr(p, ' ') + 1 : NULL;
+            if ((p = strchr(p, ' ')) != NULL)
+                p++;
         if (p && strncmp(p, "/ ", 2) == 0)
             snprintf(copy, sizeof copy, "%.*sC%s", (int)(p - line), line, p + 1);
     }
