@@ -404,7 +404,7 @@ Partial Class Form1
         Me.lbDbpass.Name = "lbDbpass"
         Me.lbDbpass.Size = New System.Drawing.Size(59, 15)
         Me.lbDbpass.TabIndex = 30
-        Me.lbDbpass.Text = "YOUR_DB_PASSWORD"
+        Me.lbDbpass.Text = ""
         Me.lbDbpass.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'lbDbpath

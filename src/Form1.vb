@@ -75,6 +75,7 @@ Public Class Form1
         Mode = 0
         Dbdrive = ""
         Pgdrive = ""
+        Dbpass = ""
 
         ' These are reset before reading, so keys missing from the ini file leave these defaults
         ' rather than values from an earlier read.
@@ -95,6 +96,9 @@ Public Class Form1
         If wkStr <> "" Then Dbdrive = wkStr
         wkStr = Inifile_Read(System.Windows.Forms.Application.StartupPath & iniFile, "SETUP", "pgdrv")
         If wkStr <> "" Then Pgdrive = wkStr
+        ' The password that the data sources log in with, shown for the PostgreSQL installer.
+        wkStr = Inifile_Read(System.Windows.Forms.Application.StartupPath & iniFile, "SETUP", "dbpass")
+        If wkStr <> "" Then Dbpass = wkStr : lbDbpass.Text = Dbpass
         Dim wkDb As String = "db"
         ' Keys db1, db2, ... are read until the first empty one, up to 1000. A gap ends the list,
         ' so db3 is ignored when db2 is missing.
@@ -533,12 +537,12 @@ Public Class Form1
             ' Each DSN is registered twice: with the 64-bit odbcconf in System32 and driver
             ' "PostgreSQL Unicode(X64)", and with the 32-bit one in SysWOW64 and driver
             ' "PostgreSQL Unicode". This lets both 64-bit and 32-bit programs find it.
-            wkarg = "/C C:\Windows\System32\odbcconf /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode(X64)" & Chr(34) & " " & Chr(34) & "DSN=klkyo|DATABASE=klkyo|SERVER=localhost|PORT=5432|UID=kokuho|PWD=YOUR_DB_PASSWORD" & wkOpt & Chr(34) & "}"
+            wkarg = "/C C:\Windows\System32\odbcconf /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode(X64)" & Chr(34) & " " & Chr(34) & "DSN=klkyo|DATABASE=klkyo|SERVER=localhost|PORT=5432|UID=kokuho|PWD=" & Dbpass & wkOpt & Chr(34) & "}"
             If RunAs("C:\Windows\System32\cmd.exe", wkarg) > 0 Then
                 Msg_write("klkyo ODBC64 データソースの作成に失敗しました。")
                 Return wkens
             End If
-            wkarg = "/C C:\Windows\SysWOW64\odbcconf.exe /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode" & Chr(34) & " " & Chr(34) & "DSN=klkyo|DATABASE=klkyo|SERVER=localhost|PORT=5432|UID=kokuho|PWD=YOUR_DB_PASSWORD" & wkOpt & Chr(34) & "}"
+            wkarg = "/C C:\Windows\SysWOW64\odbcconf.exe /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode" & Chr(34) & " " & Chr(34) & "DSN=klkyo|DATABASE=klkyo|SERVER=localhost|PORT=5432|UID=kokuho|PWD=" & Dbpass & wkOpt & Chr(34) & "}"
             If RunAs("C:\Windows\System32\cmd.exe", wkarg) > 0 Then
                 Msg_write("klkyo ODBC32 データソースの作成に失敗しました。")
                 Return wkens
@@ -546,13 +550,13 @@ Public Class Form1
             ' The per-insurer DSN and its database share the name kl & Hno.
             If txtHno.Text <> "" Then
                 wkName = "kl" & txtHno.Text
-                wkarg = "/C C:\Windows\System32\odbcconf /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode(X64)" & Chr(34) & " " & Chr(34) & "DSN=" & wkName & "|DATABASE=" & wkName & "|SERVER=localhost|PORT=5432|UID=kokuho|PWD=YOUR_DB_PASSWORD" & wkOpt & Chr(34) & "}"
+                wkarg = "/C C:\Windows\System32\odbcconf /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode(X64)" & Chr(34) & " " & Chr(34) & "DSN=" & wkName & "|DATABASE=" & wkName & "|SERVER=localhost|PORT=5432|UID=kokuho|PWD=" & Dbpass & wkOpt & Chr(34) & "}"
                 If RunAs("C:\Windows\System32\cmd.exe", wkarg) > 0 Then
                     Msg_write(wkName & " ODBC64 データソースの作成に失敗しました。")
                     Return wkens
                 End If
                 wkName = "kl" & txtHno.Text
-                wkarg = "/C C:\Windows\SysWOW64\odbcconf /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode" & Chr(34) & " " & Chr(34) & "DSN=" & wkName & "|DATABASE=" & wkName & "|SERVER=localhost|PORT=5432|UID=kokuho|PWD=YOUR_DB_PASSWORD" & wkOpt & Chr(34) & "}"
+                wkarg = "/C C:\Windows\SysWOW64\odbcconf /A {CONFIGSYSDSN " & Chr(34) & "PostgreSQL Unicode" & Chr(34) & " " & Chr(34) & "DSN=" & wkName & "|DATABASE=" & wkName & "|SERVER=localhost|PORT=5432|UID=kokuho|PWD=" & Dbpass & wkOpt & Chr(34) & "}"
                 If RunAs("C:\Windows\System32\cmd.exe", wkarg) > 0 Then
                     Msg_write(wkName & " ODBC32 データソースの作成に失敗しました。")
                     Return wkens
@@ -985,7 +989,7 @@ Public Class Form1
 
         strConnect = "DSN=" & "klkyo" & ";" &
                          "UID=" & "kokuho" & ";" &
-                         "PWD=" & "YOUR_DB_PASSWORD" & ";"
+                         "PWD=" & Dbpass & ";"
         Msg_write(" 保険者設定開始")
         Try
             sqlConnection = New Odbc.OdbcConnection(strConnect)
@@ -1048,7 +1052,7 @@ Public Class Form1
         ' Uses the DSN kl & Hno, so ODBC_Create must already have registered it.
         Dim strConnect = "DSN=" & "kl" & txtHno.Text & ";" &
                         "UID=" & "kokuho" & ";" &
-                        "PWD=" & "YOUR_DB_PASSWORD" & ";"
+                        "PWD=" & Dbpass & ";"
         Msg_write(" 保険者マスタ作成開始")
         Try
             sqlConnection = New Odbc.OdbcConnection(strConnect)
@@ -1108,7 +1112,7 @@ Public Class Form1
         Dim sqlCom As Odbc.OdbcCommand = Nothing
         Dim strConnect As String = "DSN=" & "klkyo" & ";" &
                         "UID=" & "kokuho" & ";" &
-                        "PWD=" & "YOUR_DB_PASSWORD" & ";"
+                        "PWD=" & Dbpass & ";"
         Msg_write(" 地単区分変更開始")
 
         Try
@@ -1153,7 +1157,7 @@ Public Class Form1
         Dim sqlCom As Odbc.OdbcCommand = Nothing
         Dim strConnect As String = "DSN=" & "klkyo" & ";" &
                         "UID=" & "kokuho" & ";" &
-                        "PWD=" & "YOUR_DB_PASSWORD" & ";"
+                        "PWD=" & Dbpass & ";"
         Msg_write(" 月報基礎有効開始")
 
         Try

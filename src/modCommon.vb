@@ -46,6 +46,7 @@ Module modCommon
     Public Mode As Byte = 0
     Public Dbdrive As String = ""   'FoxPro実データ(.dbf)が有るドライブ
     Public Dbpath As String = ""    'FoxPro実データ(.dbf)が有るパス(Dbdrive直下の場合は空文字)
+    Public Dbpass As String = ""    'PostgreSQLのパスワード(kwsetup.iniのdbpass)
     Public Pgdrive As String = ""   'FoxPro実行パスがネットワークの場合のドライブ
     Public Pgpath As String = ""    'FoxPro現行パスがネットワークの場合のパス(Pgdrive直下の場合は空文字)
     Public DbCount As Integer = 0   'FoxPro資材(Db)の件数

@@ -122,6 +122,19 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub Registration_LogsInWithThePasswordOfTheSettings()
+        SetIni("SETUP", "dbpass", "kwpass2")
+        EnsurePostgres()
+        Sql("postgres", "ALTER ROLE kokuho PASSWORD 'kwpass2'")
+        Try
+            CreateDatabases("005")
+            Assert.Equal("kh005" & vbLf & "kh0052", Sql("klkyo", "SELECT id FROM kluser ORDER BY id"))
+        Finally
+            Sql("postgres", "ALTER ROLE kokuho PASSWORD 'YOUR_DB_PASSWORD'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DbMaintenance_SetsChitanAndRunsTheMaintenanceProgram()
         CreateDatabases("005")
         Dim lines = Run("005", Function(f) f.CheckBox11)
