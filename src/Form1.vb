@@ -162,13 +162,13 @@ Public Class Form1
         Dim iniFile As String = lbPgpath.Text & "\KLWORK\KWSETUP.rst"
 
         ' Writes only when no result file exists yet, so the values saved on the first run are
-        ' kept and never overwritten. Returns False in that case.
+        ' kept and never overwritten. Returns False in that case, and when a write fails.
         If FileExists(iniFile) Then
             Return wkens
         End If
-        Call Inifile_Write(iniFile, "RESULT", "都道府県番号", txtTno.Text)
-        Call Inifile_Write(iniFile, "RESULT", "保険者番号", txtHno.Text)
-        Call Inifile_Write(iniFile, "RESULT", "保険者名", txtHnm.Text)
+        If Not Inifile_Write(iniFile, "RESULT", "都道府県番号", txtTno.Text) Then Return wkens
+        If Not Inifile_Write(iniFile, "RESULT", "保険者番号", txtHno.Text) Then Return wkens
+        If Not Inifile_Write(iniFile, "RESULT", "保険者名", txtHnm.Text) Then Return wkens
         wkens = True
 
         Result_put = wkens

@@ -148,13 +148,13 @@ Module modCommon
     ''' <param name="pKey"></param>
     ''' <param name="pParam"></param>
     ''' <remarks></remarks>
-    Public Sub Inifile_Write(ByVal pFile As String, ByVal pApp As String, ByVal pKey As String, ByVal pParam As String)
+    Public Function Inifile_Write(ByVal pFile As String, ByVal pApp As String, ByVal pKey As String, ByVal pParam As String) As Boolean
         Dim result As Long
 
-        ' The API result is not checked, so a failed write sets neither a return value nor Errmsg.
+        ' The API returns 0 when the write fails, and then this returns False. Errmsg is not set.
         result = WritePrivateProfileString(pApp, pKey, pParam, pFile)
-
-    End Sub
+        Inifile_Write = (result <> 0)
+    End Function
 
     '-------------------------------------------------------------------------
     'ファイルコピー
@@ -214,6 +214,8 @@ Module modCommon
                     ' A failed move returns False but leaves Errmsg as it was.
                     FileMove = False
                 End Try
+            Else
+                FileMove = False
             End If
         Catch ex As Exception
             Errmsg = ex.Message
