@@ -181,11 +181,12 @@ Public Class Form1
         Dim enc As Encoding = Encoding.GetEncoding("utf-8")
         Dim IoOpen As Boolean = False
         Dim sitefg As Boolean = False
+        Dim SW As StreamWriter = Nothing
 
         Try
             Reader = New StreamReader(ExPath & "SETUP\Config\" & appConfig, enc)
             ' Output goes to TmpPath; IIS_Configure copies it over the system file afterwards.
-            Dim SW As New StreamWriter(TmpPath & "applicationHost.config", False, Encoding.GetEncoding("utf-8"))
+            SW = New StreamWriter(TmpPath & "applicationHost.config", False, Encoding.GetEncoding("utf-8"))
             IoOpen = True
             Do Until Reader.EndOfStream = True
                 wkReda = Reader.ReadLine
@@ -211,6 +212,8 @@ Public Class Form1
 
             wkens = True
         Catch ex As Exception
+            If Reader IsNot Nothing Then Reader.Close()
+            If SW IsNot Nothing Then SW.Close()
             Msg_write("applicationHost.config 設定に失敗しました。 " & ex.Message)
         End Try
 
@@ -229,11 +232,12 @@ Public Class Form1
         Dim wkstr As String = ""
         Dim delfg As Boolean = False
         Dim sitefg As Boolean = False
+        Dim SW As StreamWriter = Nothing
 
         Try
             Reader = New StreamReader("C:\Windows\System32\Inetsrv\Config\applicationHost.config", enc)
             Reader2 = New StreamReader(ExPath & "SETUP\Config\" & appConfig, enc)
-            Dim SW As New StreamWriter(TmpPath & "applicationHost.config", False, Encoding.GetEncoding("utf-8"))
+            SW = New StreamWriter(TmpPath & "applicationHost.config", False, Encoding.GetEncoding("utf-8"))
             IoOpen = True
             Do Until Reader.EndOfStream = True
                 wkReda = Reader.ReadLine
@@ -253,7 +257,7 @@ Public Class Form1
                     delfg = True
                     Do Until Reader2.EndOfStream = True
                         wkReda2 = Reader2.ReadLine
-                        If wkReda2.IndexOf(" < Application path=") >= 0 Then
+                        If wkReda2.IndexOf("<application path=") >= 0 Then
                             wkstr = wkReda2.Replace("<application path=""/", "").Replace("""", "").Replace(">", "").Trim
                             If wkstr <> "" And wkstr.IndexOf("applicationPool=") >= 0 Then
                                 wkstr = wkstr.Substring(0, wkstr.IndexOf("applicationPool=") - 1)
@@ -286,6 +290,9 @@ Public Class Form1
             End If
             wkens = True
         Catch ex As Exception
+            If Reader IsNot Nothing Then Reader.Close()
+            If Reader2 IsNot Nothing Then Reader2.Close()
+            If SW IsNot Nothing Then SW.Close()
             Msg_write("applicationHost.config 変更に失敗しました。 " & ex.Message)
         End Try
 
