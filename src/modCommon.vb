@@ -42,7 +42,7 @@ Module modCommon
 
     Public SiteList As String = ""
     Public DelList As String = ""
-    Public Chitan As String = CStr(0)
+    Public Chitan As String = "0"
     Public Mode As Byte = 0
     Public Dbdrive As String = ""   'FoxPro実データ(.dbf)が有るドライブ
     Public Dbpath As String = ""    'FoxPro実データ(.dbf)が有るパス(Dbdrive直下の場合は空文字)
